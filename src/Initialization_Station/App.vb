@@ -18,6 +18,9 @@ Public Class AppConfig
 
     Private Const DefaultWriteSuccessScreenClear_Seconds As Double = 3.5
 
+    Private Const DefaultRFIDReaderBaud As Integer = 115200
+    Private Const DefaultLabelSize As Double = 4.0
+
     Public Sub New()
         ' Defaults come first so any setting the stored file lacks keeps its default value after
         ' loading.
@@ -42,6 +45,21 @@ Public Class AppConfig
 
     Public Property WriteSuccessScreenClear_Seconds As Double
 
+    Public Property SecondaryWebHost As String
+
+    Public Property UseCloud As Boolean
+
+    Public Property UseEncryption As Boolean
+
+    Public Property UseWebServiceEDI As Boolean
+
+    Public Property RFIDReaderBaud As Integer
+
+    ''' <summary> The reader's connection setting (its port). </summary>
+    Public Property DefaultPrinterName As String
+
+    Public Property LabelSize As Double
+
     ''' <summary>
     ''' Every persisted property is reset here; a newly added one left out starts at its type
     ''' default instead.
@@ -56,6 +74,13 @@ Public Class AppConfig
         [UseMultiAntenna] = DefaultRFIDUseMultiAntennaMode
         [RFIDWriteTimeout_Seconds] = DefaultRFIDWriteTimeout_Sec
         WriteSuccessScreenClear_Seconds = DefaultWriteSuccessScreenClear_Seconds
+        [SecondaryWebHost] = ""
+        [UseCloud] = False
+        [UseEncryption] = False
+        [UseWebServiceEDI] = False
+        [RFIDReaderBaud] = DefaultRFIDReaderBaud
+        [DefaultPrinterName] = ""
+        [LabelSize] = DefaultLabelSize
     End Sub
 
     ''' <summary>
@@ -73,7 +98,7 @@ Public Class AppConfig
         End If
 
         provider.ConfigurationSection = sectionName
-        provider.ConfigurationFile = IO.Path.Combine(Global.App.Holders.DailyRecordExporter.GetDataFolderPath(), "")
+        provider.ConfigurationFile = IO.Path.Combine(Global.App.Holders.DailyRecordExporter.GetDataFolderPath(), "Initialization_Station.config")
         provider.PropertiesToEncrypt =
             ""
         provider.EncryptionKey =

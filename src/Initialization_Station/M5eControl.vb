@@ -73,6 +73,7 @@ Public Class M5eControl
         Gen2WriteEPC
         Stopped
         Faulted
+        ctrlInvalid
     End Enum
 
     Public Enum CtrlEventId
@@ -233,6 +234,21 @@ Public Class M5eControl
 
 #End Region
 
+#Region "      Constructor"
+    Public Sub New()
+        Me.mCommandQueue = New NorthernApex.Utility.BlockingQueue(Of CtrlEvent)()
+        Me.mWriteTagEvent = New System.Threading.ManualResetEvent(False)
+        Me.mPollReaderEvent = New System.Threading.ManualResetEvent(False)
+        Me.mReadTagStopped = New System.Threading.AutoResetEvent(False)
+        Me.mWriteTagStopped = New System.Threading.AutoResetEvent(False)
+        Me.mConfigurationChangeEvent = New System.Threading.ManualResetEvent(False)
+        Me.mProcessTimeOutTimer = New System.Threading.Timer(AddressOf SetProcessTimeOut, Nothing, -1, -1)
+        Me.BaudRateList = New List(Of Integer) From {115200, 9600, 19200, 38400, 57600, 230400, 460800, 921600}
+        Me.mWakeupInterval = DEFAULT_WAKEUP_INTERVAL_MS
+        Me.mMercuryComm = New NorthernApex.RFID.ThingMagic.MercuryComm()
+    End Sub
+#End Region
+
 #Region "      Public Properties"
     Public Overrides ReadOnly Property Name As String
         Get
@@ -252,6 +268,31 @@ Public Class M5eControl
         Set(value As String)
             mComPort = value
             mSerialNumber = Nothing
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The baud rate tried first when connecting; the other rates of BaudRateList follow.
+    ''' </summary>
+    Public Property Baud As Integer
+        Get
+            Return Me.BaudRateList(0)
+        End Get
+        Set(value As Integer)
+            Me.BaudRateList.Remove(value)
+            Me.BaudRateList.Insert(0, value)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' A read or write cycle is running: the opposite of IsIdle.
+    ''' </summary>
+    Public Property IsActive As Boolean
+        Get
+            Return Not Me.mIsIdle
+        End Get
+        Set(value As Boolean)
+            Me.mIsIdle = Not value
         End Set
     End Property
 
@@ -318,8 +359,8 @@ Public Class M5eControl
             Return Me.mTxPower_dBm
         End Get
         Set(value As Double)
-            ' The clamp reads mMercuryComm, so setting this requires a connection attempt to have
-            ' created it. Only a real change signals reconfiguration.
+            ' The clamp reads mMercuryComm, which the constructor creates, so this works before
+            ' connecting. Only a real change signals reconfiguration.
             Me.TxPower_Limit(value)
             If (Me.mTxPower_dBm <> value) Then
                 Me.mTxPower_dBm = value
@@ -406,6 +447,20 @@ Public Class M5eControl
 #End Region
 
 #Region "      Public Methods"
+    ''' <summary>
+    ''' Starts the reader thread, which connects to the reader and reconnects while it is lost.
+    ''' </summary>
+    Public Sub Connect()
+        Me.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Stops the reader thread, which closes the connection on its way out.
+    ''' </summary>
+    Public Sub Disconnect(Optional Timeout_ms As Integer = 1500)
+        Me.Stop(Timeout_ms)
+    End Sub
+
     Public Sub StartReadWithTID(Timeout_ms As Integer)
         Me.mProcessTimeOut_ms = Timeout_ms
         Me.mCommandQueue.Enqueue(New CtrlEvent(CtrlEventId.ReadTagWithTID))
@@ -1002,7 +1057,7 @@ Public Class M5eControl
                 Else
                     ' A TID match keeps a tag swapped into the field mid-cycle from being written
                     ' with this record.
-                    If NorthernApex.Utility.ArrayEx.Compare(Me.mCurrentTagRec.TID, Tag.TID, False) <> 0 Then
+                    If NorthernApex.Utility.ArrayEx.Compare(Me.mCurrentTagRec.RFIDTag.TID, Tag.TID, False) <> 0 Then
                         RaiseEvent TagWriteResponse(Me, New TagRecord("Different tag in RFID field"))
                         Me.mWriteTagEvent.Reset()
                         Me.mProcessTimeOutTimer.Change(-1, -1)
@@ -1013,25 +1068,25 @@ Public Class M5eControl
                     Select Case Me.mCurrentTagRec.Status
                         ' A successful write is only marked Written; verification comes on the
                         ' next pass by reading the EPC back.
-                        Case TagRecord.TagStatus.Pending, TagRecord.TagStatus.WriteFailed
-                            If Me.WriteTag(Me.mCurrentTagRec.Tag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
-                                Me.mCurrentTagRec.Status = TagRecord.TagStatus.Written
+                        Case TagRecord.TagStatus.None, TagRecord.TagStatus.WriteError
+                            If Me.WriteTag(Me.mCurrentTagRec.RFIDTag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
+                                Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteSuccess
                                 Me.OnTagWritten(Me.mCurrentTagRec)
                             Else
-                                Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteFailed
+                                Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteError
                             End If
 
-                        Case TagRecord.TagStatus.Written
+                        Case TagRecord.TagStatus.WriteSuccess
                             Dim OmegaTag As NorthernApex.CabineTRACK.Omega.OMEGA128 = NorthernApex.CabineTRACK.Omega.OMEGA128.CastTo(Tag.EPCMemory)
                             ' A read-back that isn't OMEGA128 or doesn't match counts as a failed
                             ' verify and is rewritten in the same pass.
                             If OmegaTag Is Nothing OrElse Not OmegaTag.Matches(Me.mCurrentTagRec.NewTag) Then
                                 Me.mCurrentTagRec.Status = TagRecord.TagStatus.VerifyFailed
-                                If Me.WriteTag(Me.mCurrentTagRec.Tag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
-                                    Me.mCurrentTagRec.Status = TagRecord.TagStatus.Written
+                                If Me.WriteTag(Me.mCurrentTagRec.RFIDTag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
+                                    Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteSuccess
                                     Me.OnTagWritten(Me.mCurrentTagRec)
                                 Else
-                                    Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteFailed
+                                    Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteError
                                 End If
                             Else
                                 Dim Stopped As Boolean = Me.mWriteTagEvent.Reset()
@@ -1059,12 +1114,12 @@ Public Class M5eControl
         Dim Decoded As Boolean = NorthernApex.CabineTRACK.Omega.OMEGA128.Decode(TA.EPC, EPC)
         Dim OmegaTag As NorthernApex.CabineTRACK.Omega.OMEGA128 = TryCast(EPC, NorthernApex.CabineTRACK.Omega.OMEGA128)
         If OmegaTag Is Nothing OrElse Not OmegaTag.Matches(Me.mCurrentTagRec.NewTag) Then
-            If Me.WriteTag(Me.mCurrentTagRec.Tag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
-                Me.mCurrentTagRec.Status = TagRecord.TagStatus.Written
+            If Me.WriteTag(Me.mCurrentTagRec.RFIDTag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
+                Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteSuccess
                 Me.OnTagWritten(Me.mCurrentTagRec)
                 Return
             End If
-            Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteFailed
+            Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteError
             Me.OnTagWriteFailed(Me.mCurrentTagRec)
             Return
         End If

@@ -1,6 +1,6 @@
-Imports RenleTro
-Imports RenleTro.CabineTRACK.Omega
-Imports RenleTro.RFID.ThingMagic.C1G2
+Imports NorthernApex
+Imports NorthernApex.CabineTRACK.Omega
+Imports NorthernApex.RFID.ThingMagic.C1G2
 
 Namespace Initialization_Station
 Public Class MassWriteTagManager
@@ -42,7 +42,30 @@ Public Class TagRecord
         Verified
         Expired
         MultiTagError
+        VerifyFailed
+        Empty
+        CatlabUsed
+        CatlabBlank
+        CatlabRegistered
+        ReadError
+        ForeignTag
     End Enum
+
+    ''' <summary>
+    ''' The status the station shows for a record: one with an error text is a read error, the
+    ''' others follow the write sequence; any other status counts as a foreign tag.
+    ''' </summary>
+    Public Shared Function GetTagStatus(rec As TagRecord) As TagStatus
+        If Not String.IsNullOrEmpty(rec.LastError) Then Return TagStatus.ReadError
+        Select Case rec.Status
+            Case TagStatus.None : Return TagStatus.Empty
+            Case TagStatus.WriteSuccess : Return TagStatus.CatlabUsed
+            Case TagStatus.WriteError : Return TagStatus.CatlabBlank
+            Case TagStatus.Verified : Return TagStatus.CatlabRegistered
+            Case TagStatus.MultiTagError : Return TagStatus.ReadError
+        End Select
+        Return TagStatus.ForeignTag
+    End Function
 
     ''' <summary>
     ''' No RFID tag is set, so TagTID is "" and ToString cannot be used. Both sightings stay at

@@ -100,11 +100,11 @@ Partial Public Class frmMain
 
                 'Connect if a connection setting is known
                 If Not String.IsNullOrWhiteSpace(_connectionSetting) Then
-                    .Name = _connectionSetting
+                    .ComPort = _connectionSetting
                     .Baud = App.Configuration.RFIDReaderBaud
-                    .ReadPower = App.Configuration.RFIDReaderReadPower
+                    .TxPower = App.Configuration.TxPower_dBm
                     ' Only antenna 1 is used.
-                    .Antennas = Antennas.Antenna1
+                    .Antenna = Antennas.Antenna1
 
                     .Connect()
                 End If
@@ -148,7 +148,7 @@ Partial Public Class frmMain
 
         If _hostControl Is Nothing Then
 
-            _hostControl = New HostControl(App.Configuration.PrimaryWebHost, App.Configuration.SecondaryWebHost, _rfidReader.Reader)
+            _hostControl = New HostControl(App.Configuration.HostServerIPAdrs, App.Configuration.SecondaryWebHost, _rfidReader.Id)
 
             With _hostControl
                 'add events
@@ -164,7 +164,7 @@ Partial Public Class frmMain
             Return
         End If
 
-        _hostControl.Authenticate(App.Configuration.PrimaryWebHost, App.Configuration.SecondaryWebHost)
+        _hostControl.Authenticate(App.Configuration.HostServerIPAdrs, App.Configuration.SecondaryWebHost)
 
     End Sub
 

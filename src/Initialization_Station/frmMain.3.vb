@@ -19,11 +19,11 @@ Partial Public Class frmMain
 
         ' Losing the host clears the station and returns the operator to the station tab.
         If Not bConnected Then
-            tbStationName.Text = ""
-            tbVesselStatus.Text = "Not connected to OMEGA."
-            tcMain.SelectedTab = tpStation
+            lblStation.Text = ""
+            lblLogOnStatusMessage.Text = "Not connected to OMEGA."
+            TabControl.SelectedTab = tabStationLogOn
         Else
-            tbVesselStatus.Text = ""
+            lblLogOnStatusMessage.Text = ""
         End If
 
         UpdateHostStatus()
@@ -36,21 +36,21 @@ Partial Public Class frmMain
 
         If auth.HasError Then
             _antennaPort = 0
-            tbVesselStatus.Text = auth.ErrMsg
+            lblLogOnStatusMessage.Text = auth.ErrMsg
         Else
-            cbStation.Text = CStr(auth.AssignedStationNumber)
+            txtStationId.Text = CStr(auth.AssignedStationNumber)
         End If
 
         ' Re-selects the station only when the server assigned a number of 1 or more and
         ' reassignment is allowed; otherwise control falls through to "Wrong Station", even after
         ' a reply with no error.
         If Not (auth.AssignedStationNumber < 1) And _allowReassignment Then
-            cbStation.Text = CStr(auth.AssignedStationNumber)
+            txtStationId.Text = CStr(auth.AssignedStationNumber)
             OnStationSelected(Nothing, Nothing)
             Exit Sub
         End If
 
-        tbStationName.Text = "Wrong Station"
+        lblStation.Text = "Wrong Station"
     End Sub
 #End Region
 
@@ -86,22 +86,22 @@ Partial Public Class frmMain
 
         Select Case Status
             Case TagRecord.TagStatus.Empty
-                SetLabelStyle(lblRfidStatus, FormatMessages.ProgramBegin, Color.Black, Color.Yellow)
+                SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.ProgramBegin, Color.Black, Color.Yellow)
 
             Case TagRecord.TagStatus.CatlabUsed
-                SetLabelStyle(lblRfidStatus, FormatMessages.CatlabUsed, Color.Black, Color.Yellow)
+                SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.CatlabUsed, Color.Black, Color.Yellow)
 
             Case TagRecord.TagStatus.CatlabBlank
-                SetLabelStyle(lblRfidStatus, FormatMessages.CatlabBlank, Color.Black, Color.Yellow)
+                SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.CatlabBlank, Color.Black, Color.Yellow)
 
             Case TagRecord.TagStatus.CatlabRegistered
-                SetLabelStyle(lblRfidStatus, FormatMessages.CatlabRegistered, Color.Black, Color.LimeGreen)
+                SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.CatlabRegistered, Color.Black, Color.LimeGreen)
                 ' Only registered tags are handed on for processing.
                 HandleTagRecord(rec)
 
             Case TagRecord.TagStatus.ReadError
-                SetLabelStyle(lblRfidStatus, rec.ErrMsg, Color.White, Color.Red)
-                btnRetry.Enabled = True
+                SetLabelStyle(lblTagDisplayStatusMsg, rec.LastError, Color.White, Color.Red)
+                btnRetryWrite.Enabled = True
 
             ' Foreign tags leave the status label unchanged.
             Case TagRecord.TagStatus.ForeignTag
@@ -116,8 +116,8 @@ Partial Public Class frmMain
 
         ' A timeout marks the reader inactive, and Retry lets the operator start again.
         _rfidReader.IsActive = False
-        SetLabelStyle(lblRfidStatus, FormatMessages.TimeOut, Color.White, Color.Red)
-        btnRetry.Enabled = True
+        SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.TimeOut, Color.White, Color.Red)
+        btnRetryWrite.Enabled = True
 
     End Sub
 #End Region
@@ -155,31 +155,31 @@ Partial Public Class frmMain
 
     Private Sub OnStationSelected(sender As Object, e As EventArgs)
         ' CInt raises an exception when the box text is empty or not numeric.
-        Dim stationNumber As Integer = CInt(cbStation.Text)
+        Dim stationNumber As Integer = CInt(txtStationId.Text)
         Dim station As Station = Nothing
         ' The antenna port takes the station number, and an authentication error resets it to 0.
         _antennaPort = stationNumber
 
         If _hostControl.GetStation(stationNumber, station) Then
-            tbStationName.Text = station.Name
-            App.Holders.DailyRecordExporter.ExportStationFields(station)
-            tbVesselStatus.Text = ""
-            tbCBN.Text = ""
+            lblStation.Text = station.Name
+            Global.App.Holders.DailyRecordExporter.ExportStationFields(station)
+            lblLogOnStatusMessage.Text = ""
+            txtBarcode.Text = ""
             _barcodeEngine.EnableScanner(CInt(_lastBarcode))
             tbSerialNumber.Text = ""
-            tcMain.SelectedTab = tpScan
+            TabControl.SelectedTab = tabBarcode
             Exit Sub
         End If
 
-        tbStationName.Text = ""
+        lblStation.Text = ""
         ' A failed lookup that still returns a station carries its own error; otherwise the host's
         ' error is shown.
         If station IsNot Nothing Then
-            tbVesselStatus.Text = station.ErrMsg
+            lblLogOnStatusMessage.Text = station.ErrMsg
             Exit Sub
         End If
 
-        tbVesselStatus.Text = _hostControl.ErrMsg
+        lblLogOnStatusMessage.Text = _hostControl.ErrMsg
     End Sub
 
     Private Sub OnStationListRefresh(sender As Object, e As EventArgs)
@@ -193,9 +193,10 @@ Partial Public Class frmMain
             End If
         End If
 
-        ' Unhooking stops host events from calling into a disposed form.
-        RemoveHandler _hostControl.OnConnectionStatusChanged, AddressOf OnHostConnectionChanged
-        RemoveHandler _hostControl.OnServerConnectionStatusChanged, AddressOf OnHostConnectionChanged
+        ' Releasing the host and the scanner unhooks their events, so they stop calling into the
+        ' disposed form.
+        DisconnectHost()
+        ReleaseBarcodeScanner()
     End Sub
 End Class
 End Namespace

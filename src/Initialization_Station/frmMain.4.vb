@@ -1,18 +1,18 @@
-Imports RenleTro
-Imports RenleTro.CabineTRACK
-Imports RenleTro.RFID.ThingMagic
+Imports NorthernApex
+Imports NorthernApex.CabineTRACK
+Imports NorthernApex.RFID.ThingMagic
 Namespace Initialization_Station
 Partial Public Class frmMain
     Inherits Form
 
-    Private Sub HandleTagRecord(ByVal tagRecord As Omega.TagRecord)
+    Private Sub HandleTagRecord(ByVal tagRecord As TagRecord)
 
         ' The observation is stamped with local time and the port held in _antennaPort, not a port
         ' taken from the tag record.
         Dim obs = New Omega.TagObservation(DateTime.Now,
-                                           tagRecord.TagID,
+                                           tagRecord.TagTID,
                                            _antennaPort,
-                                           tagRecord.LastDetected,
+                                           tagRecord.LastSeen,
                                            0,
                                            0,
                                            Omega.TagObservation.ObservationType.Read)
@@ -20,6 +20,7 @@ Partial Public Class frmMain
         'execute the send routine
         If _hostControl.PostTags(obs) Then
             pnlPostSuccess.Visible = True
+            tmrFlashCount.Start()
         Else
             ' On failure the post panel is not hidden here, so a success shown earlier stays
             ' visible.
@@ -33,11 +34,11 @@ Partial Public Class frmMain
         Dim deviceName = GetLanguageString(3576)
         If (Not _rfidReader Is Nothing) Then
             isResponding = IsReaderResponding()
-            deviceName = _rfidReader.DeviceName
+            deviceName = _rfidReader.ComPort
         End If
-        lblMaestroStatus.Text = StringManager.Instance.getLanguageString(3583, deviceName)
-        lblMaestroStatus.BackColor = If(isResponding, Color.SpringGreen, Color.Red)
-        lblMaestroStatus.ForeColor = If(isResponding, Color.Black, Color.White)
+        lblReaderStatus.Text = StringManager.Instance.getLanguageString(3583, deviceName)
+        lblReaderStatus.BackColor = If(isResponding, Color.SpringGreen, Color.Red)
+        lblReaderStatus.ForeColor = If(isResponding, Color.Black, Color.White)
     End Sub
 
     Private Sub UpdateHostStatus()
@@ -58,9 +59,9 @@ Partial Public Class frmMain
             End If
         End If
         Dim status = String.Format(GetLanguageString(3859), If(isResponding, GetLanguageString(3895), GetLanguageString(3878)))
-        lblHostStatus.Text = status
-        lblHostStatus.BackColor = If(isResponding, Color.SpringGreen, Color.Red)
-        lblHostStatus.ForeColor = If(isResponding, Color.Black, Color.White)
+        lblCoreStatus.Text = status
+        lblCoreStatus.BackColor = If(isResponding, Color.SpringGreen, Color.Red)
+        lblCoreStatus.ForeColor = If(isResponding, Color.Black, Color.White)
     End Sub
 
     Private Sub UpdateBarcodeStatus()
@@ -101,7 +102,7 @@ Partial Public Class frmMain
         ' until that value is cleared.
         _barcodeEngine.ScannerEnabled = String.IsNullOrEmpty(_lastBarcode)
         lblLastBarcode.Text = ""
-        tabMain.SelectedTab = tabDeploy
+        TabControl.SelectedTab = tabBarcode
     End Sub
 
 End Class

@@ -128,6 +128,106 @@ Partial Public Class frmMain
 
 #End Region
 
+#Region " Form wiring "
+
+    ''' <summary>
+    ''' Joins the controls to their handlers. OnFormLoad is not joined to Load: it needs the
+    ''' scanner, which OnLoad creates after Load has run.
+    ''' </summary>
+    Private Sub InitializeForm()
+        AddHandler btnLogOn.Click, AddressOf OnStationSelected
+        AddHandler btnLookUp.Click, Sub(sender As Object, e As EventArgs) HandleTagRead(txtBarcode.Text)
+        AddHandler btnRetryWrite.Click, Sub(sender As Object, e As EventArgs) HandleTagRead(lblLastBarcode.Text)
+        AddHandler btnStopScan.Click, Sub(sender As Object, e As EventArgs) _rfidReader.StopWriteTag()
+        AddHandler btnLogOut.Click, AddressOf OnLogOut
+        AddHandler btnMenu.Click, Sub(sender As Object, e As EventArgs) cmsMenu.Show(btnMenu, New Point(0, btnMenu.Height))
+        AddHandler mnuOptions.Click, AddressOf OnOptions
+        AddHandler mnuExit.Click, Sub(sender As Object, e As EventArgs) Me.Close()
+        AddHandler tmrFlashCount.Tick, AddressOf OnScreenClearTimer
+        AddHandler Me.Disposed, AddressOf OnFormDisposing
+        tmrFlashCount.Interval = CInt(App.Configuration.WriteSuccessScreenClear_Seconds * 1000)
+    End Sub
+
+    ''' <summary> Back to the log-on tab with the station cleared and the scanner off. </summary>
+    Private Sub OnLogOut(sender As Object, e As EventArgs)
+        lblStation.Text = ""
+        _antennaPort = 0
+        _barcodeEngine.ScannerEnabled = False
+        TabControl.SelectedTab = tabStationLogOn
+    End Sub
+
+    ''' <summary>
+    ''' Behind the password: asks for the reader's connection setting, saves it and restarts the
+    ''' reader with it. A blank answer changes nothing.
+    ''' </summary>
+    Private Sub OnOptions(sender As Object, e As EventArgs)
+        If Not ValidatePassword(App.Configuration.InstalledResourceCode) Then Return
+        Dim setting As String = InputBox("Reader connection (port):", mnuOptions.Text, _connectionSetting)
+        If String.IsNullOrWhiteSpace(setting) Then Return
+        _connectionSetting = setting
+        App.Configuration.DefaultPrinterName = setting
+        App.Configuration.Write()
+        InitRfidReader()
+    End Sub
+
+    ''' <summary> After a successful post has been shown, readies the screen for the next door. </summary>
+    Private Sub OnScreenClearTimer(sender As Object, e As EventArgs)
+        tmrFlashCount.Stop()
+        OnFormLoad(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the door's record for a barcode and starts writing the record's tag. A barcode the
+    ''' host does not know shows the host's error instead.
+    ''' </summary>
+    Private Sub HandleTagRead(ByVal barcode As String)
+        Dim record As DailyRecord = Nothing
+        lblLastBarcode.Text = barcode
+        If Not _hostControl.GetDailyRecord(barcode, record) Then
+            lblBarcodeStatusMessage.Text = _hostControl.ErrMsg
+            Return
+        End If
+
+        lblBarcodeStatusMessage.Text = ""
+        dgvCartContents.DataSource = Global.App.Holders.DailyRecordExporter.BuildFieldEntries(record)
+        TabControl.SelectedTab = tabDisplayRecord
+
+        Dim newTag As New OMEGA128(record.tag_id)
+        tbEPCID.Text = newTag.ToString()
+        btnRetryWrite.Enabled = False
+        _rfidReader.StartWriteTag(CInt(App.Configuration.RFIDWriteTimeout_Seconds * 1000), newTag)
+    End Sub
+
+#End Region
+
+#Region " helpers "
+
+    Private Sub SetLabelStyle(label As Label, text As String, foreColor As Color, backColor As Color)
+        label.Text = text
+        label.ForeColor = foreColor
+        label.BackColor = backColor
+    End Sub
+
+    Private Sub SetText(control As Control, text As String)
+        control.Text = text
+    End Sub
+
+    Private Function IsReaderResponding() As Boolean
+        Return _rfidReader.IsConnected
+    End Function
+
+    ''' <summary> Reads the reader's connection setting, kept as DefaultPrinterName. </summary>
+    Private Sub PrinterSetup(ByRef setting As String)
+        setting = App.Configuration.DefaultPrinterName
+    End Sub
+
+    ''' <summary> Start is enabled only while every rule of the form validator holds. </summary>
+    Private Sub OnControlValidated(control As Control, isValid As Boolean)
+        btnStart.Enabled = isValid
+    End Sub
+
+#End Region
+
 #End Region
 End Class
 End Namespace

@@ -76,6 +76,11 @@ Namespace App.Holders
             Return MyBase.OnStartup(eventArgs)
         End Function
 
+        Protected Overrides Sub OnStartupNextInstance(ByVal eventArgs As Global.Microsoft.VisualBasic.ApplicationServices.StartupNextInstanceEventArgs)
+            MyBase.OnStartupNextInstance(eventArgs)
+            ShowMainWindow()
+        End Sub
+
         Protected Overrides Function OnUnhandledException(ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs) As Boolean
             Dim result As DialogResult = MessageBox.Show("" & e.Exception.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return MyBase.OnUnhandledException(e)
