@@ -593,8 +593,9 @@ Public Class M5eControl
 #Region "      Internal Event Handlers"
     Private Sub ProcessCommand(Evt As CtrlEvent)
         Select Case Evt.EventId
-            ' The configuration result is ignored; polling starts even if it failed.
-            Case CtrlEventId.ReadTagStart
+            ' The configuration result is ignored; polling starts even if it failed. Polling reads
+            ' the TID bank, so both read starts poll alike.
+            Case CtrlEventId.ReadTagStart, CtrlEventId.ReadTagWithTID
                 Dim s As Boolean = Me.ReaderConfigure()
                 Me.mPollReaderEvent.Set()
 
