@@ -17,11 +17,7 @@ Namespace NorthernApex.CabineTRACK.Omega
         Public Shared Property DataFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(HostControl).Assembly.Location), "omega-host.txt")
 
         Private _primaryHost As String
-        Private _secondaryHost As String
         Private ReadOnly _readerId As String
-        Private _useCloud As Boolean
-        Private _useEncryption As Boolean
-        Private _useWebServiceEDI As Boolean
 
         ' Sections of the data file, keyed by header such as "station 1".
         Private _sections As Dictionary(Of String, Dictionary(Of String, String))
@@ -31,14 +27,11 @@ Namespace NorthernApex.CabineTRACK.Omega
 
         Public Sub New(primaryHost As String, secondaryHost As String, readerId As String)
             _primaryHost = primaryHost
-            _secondaryHost = secondaryHost
             _readerId = readerId
         End Sub
 
+        ' The stand-in has no cloud, encryption or EDI link to choose.
         Public Sub Initialize(useCloud As Boolean, useEncryption As Boolean, useWebServiceEDI As Boolean)
-            _useCloud = useCloud
-            _useEncryption = useEncryption
-            _useWebServiceEDI = useWebServiceEDI
         End Sub
 
         Public Sub Connect()
@@ -53,7 +46,6 @@ Namespace NorthernApex.CabineTRACK.Omega
 
         Public Sub Authenticate(primaryHost As String, secondaryHost As String)
             _primaryHost = primaryHost
-            _secondaryHost = secondaryHost
 
             If Not Answers() Then
                 RaiseEvent ConnectionStatusChanged(Me, False)
@@ -70,16 +62,8 @@ Namespace NorthernApex.CabineTRACK.Omega
 
         Public Function GetStation(stationNumber As Integer, ByRef station As Station) As Boolean
             station = Nothing
-            If Not _isResponding Then
-                _error = NoAnswerMessage()
-                Return False
-            End If
-
             Dim values As Dictionary(Of String, String) = Nothing
-            If Not _sections.TryGetValue("station " & stationNumber.ToString(CultureInfo.InvariantCulture), values) Then
-                _error = String.Format("Station {0} is not known to the host.", stationNumber)
-                Return False
-            End If
+            If Not Lookup("station " & stationNumber.ToString(CultureInfo.InvariantCulture), String.Format("Station {0} is not known to the host.", stationNumber), values) Then Return False
 
             station = New Station()
             station.Number = stationNumber
@@ -93,16 +77,8 @@ Namespace NorthernApex.CabineTRACK.Omega
 
         Public Function GetDailyRecord(barCode As String, ByRef record As DailyRecord) As Boolean
             record = Nothing
-            If Not _isResponding Then
-                _error = NoAnswerMessage()
-                Return False
-            End If
-
             Dim values As Dictionary(Of String, String) = Nothing
-            If Not _sections.TryGetValue("door " & If(barCode, "").Trim(), values) Then
-                _error = String.Format("Bar code {0} is not known to the host.", barCode)
-                Return False
-            End If
+            If Not Lookup("door " & If(barCode, "").Trim(), String.Format("Bar code {0} is not known to the host.", barCode), values) Then Return False
 
             record = New DailyRecord()
             For Each pair As KeyValuePair(Of String, String) In values
@@ -121,15 +97,7 @@ Namespace NorthernApex.CabineTRACK.Omega
                 Return False
             End If
 
-            Dim postFile As String = IO.Path.ChangeExtension(DataFile, ".posts.txt")
-            Try
-                IO.File.AppendAllText(postFile, observation.ToString() & Environment.NewLine)
-            Catch ex As IO.IOException
-                _lastPostResult = PostResult.Failed
-                _error = ex.Message
-                Return False
-            End Try
-
+            IO.File.AppendAllText(IO.Path.ChangeExtension(DataFile, ".posts.txt"), observation.ToString() & Environment.NewLine)
             _lastPostResult = PostResult.Success
             Return True
         End Function
@@ -162,17 +130,24 @@ Namespace NorthernApex.CabineTRACK.Omega
         Private Function Answers() As Boolean
             _sections = Nothing
             Dim host As String = If(_primaryHost, "").Trim()
-            If host = "127.0.0.1" OrElse String.Equals(host, "localhost", StringComparison.OrdinalIgnoreCase) Then
-                Try
-                    _sections = ReadSections(DataFile)
-                Catch ex As IO.IOException
-                Catch ex As UnauthorizedAccessException
-                End Try
+            If (host = "127.0.0.1" OrElse String.Equals(host, "localhost", StringComparison.OrdinalIgnoreCase)) AndAlso IO.File.Exists(DataFile) Then
+                _sections = ReadSections(DataFile)
             End If
 
             _isResponding = _sections IsNot Nothing
             If Not _isResponding Then _error = NoAnswerMessage()
             Return _isResponding
+        End Function
+
+        ' The section under key; False with the error set when the host does not answer or lacks it.
+        Private Function Lookup(key As String, unknownMessage As String, ByRef values As Dictionary(Of String, String)) As Boolean
+            If Not _isResponding Then
+                _error = NoAnswerMessage()
+                Return False
+            End If
+            If _sections.TryGetValue(key, values) Then Return True
+            _error = unknownMessage
+            Return False
         End Function
 
         Private Function NoAnswerMessage() As String

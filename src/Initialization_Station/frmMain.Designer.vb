@@ -1,5 +1,3 @@
-Option Strict Off
-
 Namespace Initialization_Station
 Partial Public Class frmMain
 
