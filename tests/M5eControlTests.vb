@@ -48,6 +48,17 @@ Public Class M5eControlTests
         Return New RFIDTag(tid, New OMEGA128(last.ToString("X")).Words, tid, 1, -50)
     End Function
 
+    Private Sub AssertOnlyTheOmegaTagIsRead()
+        Assert.True(WaitFor(Function() Logged("Read:").Any(), 5000))
+        Assert.Equal("Read:" & NewTag.ToString() & "/" & OmegaTidWords, Logged("Read:").First())
+    End Sub
+
+    Private Sub AssertNoMoreReads()
+        Dim reads As Integer = Logged("Read:").Count
+        Threading.Thread.Sleep(1200)
+        Assert.Equal(reads, Logged("Read:").Count)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Reader IsNot Nothing Then Reader.Disconnect(4000)
     End Sub
@@ -75,24 +86,18 @@ Public Class M5eControlTests
     <Fact>
     Public Sub ReadTagReportsOmegaTagsUntilStopped()
         Open(FieldFile(BlankTag, OmegaTid & " " & NewTag.ToString())).StartReadTag(8000)
-        Assert.True(WaitFor(Function() Logged("Read:").Any(), 5000))
-        Assert.Equal("Read:" & NewTag.ToString() & "/" & OmegaTidWords, Logged("Read:").First())
+        AssertOnlyTheOmegaTagIsRead()
         Reader.StopReadTag()
         Assert.True(WaitFor(Function() Seen("State:Idle"), 5000))
-        Dim reads As Integer = Logged("Read:").Count
-        Threading.Thread.Sleep(1200)
-        Assert.Equal(reads, Logged("Read:").Count)
+        AssertNoMoreReads()
     End Sub
 
     <Fact>
     Public Sub ReadWithTidCarriesTheTidAndStopsWithWait()
         Open(FieldFile(OmegaTid & " " & NewTag.ToString(), SecondTag)).StartReadWithTID(8000)
-        Assert.True(WaitFor(Function() Logged("Read:").Any(), 5000))
-        Assert.Equal("Read:" & NewTag.ToString() & "/" & OmegaTidWords, Logged("Read:").First())
+        AssertOnlyTheOmegaTagIsRead()
         Assert.True(Reader.StopReadTagWithWait(4000))
-        Dim reads As Integer = Logged("Read:").Count
-        Threading.Thread.Sleep(1200)
-        Assert.Equal(reads, Logged("Read:").Count)
+        AssertNoMoreReads()
     End Sub
 
     <Fact>
