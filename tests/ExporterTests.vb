@@ -23,10 +23,10 @@ Public Class ExporterTests
 
     <Fact>
     Public Sub FieldEntriesFollowTheStationOrder()
-        Exporter.ExportStationFields(New Station With {.DisplayList_01 = "Quantity", .DisplayList_02 = "Bar_Code", .DisplayList_03 = "Wdth_Dpth"})
+        Exporter.ExportStationFields(New Station With {.DisplayList_01 = "Quantity", .DisplayList_02 = "Bar_Code", .DisplayList_03 = "Wdth_Dpth", .DisplayList_04 = " Wood "})
         Dim entries = Exporter.BuildFieldEntries(Door())
-        Assert.Equal(New String() {"Quantity", "Bar_Code", "Wdth_Dpth"}, entries.Select(Function(f) f.DisplayName))
-        Assert.Equal(New String() {"2", "100001", 15.5.ToString()}, entries.Select(Function(f) f.DisplayValue))
+        Assert.Equal(New String() {"Quantity", "Bar_Code", "Wdth_Dpth", " Wood "}, entries.Select(Function(f) f.DisplayName))
+        Assert.Equal(New String() {"2", "100001", 15.5.ToString(), "Maple"}, entries.Select(Function(f) f.DisplayValue))
     End Sub
 
     <Fact>

@@ -101,17 +101,17 @@ Module DailyRecordExporter
 
     ''' <summary>
     ''' Returns String.Empty when the name matches no constant or when the lookup throws. A Nothing
-    ''' fieldName makes ToUpper throw, and that case is logged and likewise returns String.Empty.
+    ''' fieldName makes Trim throw, and that case is logged and likewise returns String.Empty.
     ''' </summary>
     Public Function GetFieldValue(ByVal fieldName As String, ByVal record As DailyRecord) As String
         Dim fieldValue As String = String.Empty
 
         Try
             With record
-                ' The lookup is case-insensitive only for the caller's name. Because fieldName is
-                ' upper-cased before matching, a constant containing lowercase letters can never
-                ' match.
-                Select Case fieldName.ToUpper()
+                ' The lookup is case-insensitive only for the caller's name, and ignores the spaces
+                ' around it. Because fieldName is upper-cased before matching, a constant containing
+                ' lowercase letters can never match.
+                Select Case fieldName.Trim().ToUpper()
                     Case CONST_BarCode : fieldValue = .Bar_Code
                     Case CONST_ListNum : fieldValue = .ListNum
                     Case CONST_KitchenNum : fieldValue = .KitchenNum
