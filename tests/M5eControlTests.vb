@@ -125,6 +125,7 @@ Public Class M5eControlTests
         Dim field As String = FieldFile(BlankTag, SecondTag)
         Open(field).StartWriteTag(8000, NewTag)
         Assert.True(WaitFor(Function() Logged("Write:").Any(), 5000))
+        Assert.Equal("Write:WriteError", Logged("Write:").First())
         Assert.False(String.IsNullOrEmpty(Records(0).LastError))
         Assert.Equal(TagRecord.TagStatus.ReadError, TagRecord.GetTagStatus(Records(0)))
         Assert.Equal({BlankTag, SecondTag}, File.ReadAllLines(field))
@@ -134,7 +135,7 @@ Public Class M5eControlTests
     Public Sub StopWriteTagWithWaitEndsTheCycle()
         Open(FieldFile()).StartWriteTag(1500, NewTag)
         Assert.True(WaitFor(Function() Seen("State:WritingTag"), 5000))
-        Assert.True(Reader.StopWriteTagWithWait(4000))
+        Assert.True(Reader.StopWriteTagWithWait())
         Assert.False(WaitFor(Function() Seen("Timeout"), 700))
         Assert.True(Reader.IsIdle)
     End Sub

@@ -421,7 +421,7 @@ Public Class M5eControl
         End Set
     End Property
 
-    Protected mGen2StartingQ As Byte
+    Protected mGen2StartingQ As Byte = 4
     Public Property Gen2StartingQ As Byte
         Get
             Return Me.mGen2StartingQ
@@ -500,9 +500,7 @@ Public Class M5eControl
     End Sub
 
     ''' <summary>
-    ''' The WriteTagStop handler can block up to 1500 ms on mPollReaderEvent before it signals. With
-    ''' reads inactive, the default 1500 ms wait here can therefore expire first. Otherwise this
-    ''' follows the same rules as StopReadTagWithWait.
+    ''' Follows the same rules as StopReadTagWithWait.
     ''' </summary>
     Public Function StopWriteTagWithWait(Optional Timeout_ms As Integer = 1500) As Boolean
         Dim r As Boolean = False
@@ -639,11 +637,9 @@ Public Class M5eControl
             Case CtrlEventId.WriteTagStop
                 Me.mProcessTimeOutTimer.Change(-1, -1)
                 Me.mWriteTagEvent.Reset()
-                ' On a set manual-reset event WaitOne returns True at once, so active read polling
-                ' ends a write stop in Faulted. mPollReaderEvent is only set from ThreadMain, so
-                ' with polling off this blocks the reader thread the full 1500 ms before going
-                ' Idle.
-                If (Me.mPollReaderEvent.WaitOne(1500, False) = False) Then
+                ' A zero wait only tests mPollReaderEvent: active read polling ends a write stop in
+                ' Faulted, and with polling off the stop goes Idle at once.
+                If (Me.mPollReaderEvent.WaitOne(0, False) = False) Then
                     Me.mIsIdle = True
                     Me.SetState(CtrlState.Idle)
                 Else
@@ -842,8 +838,8 @@ Public Class M5eControl
     ''' <summary>
     ''' Resetting the event first means a property changed while this runs sets it again, and
     ''' ThreadMain reconfigures on its next pass. This also runs on every ReadTagStart and
-    ''' WriteTagStart. Antenna, Gen2Session and Gen2Target, whose setters don't signal, take effect
-    ''' then.
+    ''' WriteTagStart. Antenna, Gen2Session, Gen2Target and Gen2StartingQ, whose setters don't
+    ''' signal, take effect then.
     ''' </summary>
     Private Function ReaderConfigure() As Boolean
         Dim r As Boolean = True
@@ -869,8 +865,7 @@ Public Class M5eControl
             r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.InventoryTarget, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), CType(0, Byte), CType(Me.mGen2Target, Byte))
         End If
         If (r) Then
-            ' The starting Q sent is the literal 4; Gen2StartingQ is not read here.
-            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.StartingQValue, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), Nothing, CType(4, Byte))
+            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.StartingQValue, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), Nothing, CType(Me.mGen2StartingQ, Byte))
         End If
         Return r
 
@@ -1043,7 +1038,7 @@ Public Class M5eControl
         Dim Result As Boolean = True
         Dim TagList As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = Nothing
         Try
-            If Me.ReadTIDs(6, 500, TagList) Then
+            If Me.ReadTIDs(6, 500, TagList) AndAlso TagList.Count > 0 Then
                 If TagList.Count > 1 Then
                     RaiseEvent TagWriteResponse(Me, New TagRecord("More than one tag in RFID field, count=" & TagList.Count.ToString()))
                     Me.mWriteTagEvent.Reset()
@@ -1221,9 +1216,11 @@ Public Class M5eControl
                     Else
                         TagRequest.ErrorMsg = "Tag data doesn't matchrequested value"
                         TagRequest.WriteSuccess = False
+                        r = False
                     End If
                 Else
                     TagRequest.ErrorMsg = "Correct tag not in Antenna"
+                    r = False
                 End If
 
             End If

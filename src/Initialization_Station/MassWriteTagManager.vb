@@ -73,7 +73,6 @@ Public Class TagRecord
     ''' </summary>
     Public Sub New(ErrMsg As String)
         _status = TagRecord.TagStatus.WriteError
-        _status = TagRecord.TagStatus.None
         _lastError = ErrMsg
     End Sub
 
@@ -83,7 +82,6 @@ Public Class TagRecord
         _newTag = Nothing
         _firstSeen = DateTime.Now
         _lastSeen = DateTime.Now
-        _status = TagRecord.TagStatus.WriteSuccess
     End Sub
 
     Public Sub New(RFIDTag As RFIDTag, NewTag As OMEGA128)
