@@ -22,8 +22,7 @@ Partial Public Class frmMain
             pnlPostSuccess.Visible = True
             tmrFlashCount.Start()
         Else
-            ' On failure the post panel is not hidden here, so a success shown earlier stays
-            ' visible.
+            pnlPostSuccess.Visible = False
             SetLabelStyle(lblStatus, _hostControl.LastErrorMessage, Color.Red, Color.White)
         End If
     End Sub
