@@ -206,8 +206,8 @@ Partial Public Class frmMain
 
                     For Each device As scanner In .Scanners
 
-                        ' _lastBarcode holds the device name here.
-                        _lastBarcode = CStr(device.Name)
+                        ' The device's name is its scanner id.
+                        _scannerId = CStr(device.Name)
 
                         ' The name check ignores case. Every model except the Stinger II opens in
                         ' USB keyboard host mode.
@@ -219,7 +219,7 @@ Partial Public Class frmMain
                         Else
                             ' CInt throws on a non-numeric name. The exception is logged and the
                             ' rest of the scanners are skipped.
-                            .Open(CInt(_lastBarcode))
+                            .Open(CInt(_scannerId))
                         End If
                     Next
 

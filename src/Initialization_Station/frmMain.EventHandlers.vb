@@ -70,7 +70,7 @@ Partial Public Class frmMain
             End If
 
         Catch ex As Exception
-            logger.Log(LogLevel.Error, "{0}.{1} -'{2}'", Me.Name, "OnRfidConnectionChanged", ex.Message)
+            Logger.Log(LogLevel.Error, "{0}.{1} -'{2}'", Me.Name, "OnRfidConnectionChanged", ex.Message)
             ' Any exception here ends the application.
             AppSettings.WaitAndExit()
         End Try
@@ -139,16 +139,16 @@ Partial Public Class frmMain
 
         ' The scanner ID is kept as text and converted back with CInt wherever the engine needs
         ' it.
-        _lastBarcode = CStr(sender.ScannerID)
+        _scannerId = CStr(sender.ScannerID)
 
         ' Scanners not already in USB-SNAPI mode are switched to SNAPI.
         If sender.HostMode <> "USB-SNAPI" Then
-            _barcodeEngine.SetHostMode(CInt(_lastBarcode), USBHostMode.SNAPI, True, True)
+            _barcodeEngine.SetHostMode(CInt(_scannerId), USBHostMode.SNAPI, True, True)
         End If
 
         UpdateBarcodeStatus()
 
-        logger.Log(LogLevel.Debug, "{0}.{1}-{2}, connected: {3}", sender.ScannerID, sender.ModelNumber, _
+        Logger.Log(LogLevel.Debug, "{0}.{1}-{2}, connected: {3}", sender.ScannerID, sender.ModelNumber, _
             sender.SerialNumber, _
             IIf(bConnected, "Yes", "No"))
     End Sub
@@ -165,7 +165,7 @@ Partial Public Class frmMain
             Global.App.Holders.DailyRecordExporter.ExportStationFields(station)
             lblLogOnStatusMessage.Text = ""
             txtBarcode.Text = ""
-            _barcodeEngine.EnableScanner(CInt(_lastBarcode))
+            _barcodeEngine.EnableScanner(CInt(_scannerId))
             tbSerialNumber.Text = ""
             TabControl.SelectedTab = tabBarcode
             Exit Sub

@@ -97,9 +97,9 @@ Partial Public Class frmMain
         pnlPostSuccess.Visible = False
         SetLabelStyle(lblStatus, "", Color.SpringGreen, Color.DarkGreen)
         SetText(tbEPCID, "")
-        ' The scanner is enabled only while no barcode is held. A stored barcode keeps it disabled
+        ' The scanner is enabled only while no scanner id is held. A stored id keeps it disabled
         ' until that value is cleared.
-        _barcodeEngine.ScannerEnabled = String.IsNullOrEmpty(_lastBarcode)
+        _barcodeEngine.ScannerEnabled = String.IsNullOrEmpty(_scannerId)
         lblLastBarcode.Text = ""
         TabControl.SelectedTab = tabBarcode
     End Sub

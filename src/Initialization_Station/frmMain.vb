@@ -87,7 +87,7 @@ Partial Public Class frmMain
     ''' assigned.
     ''' </summary>
     Private _readerState As M5eControl.CtrlState = M5eControl.CtrlState.ctrlInvalid
-    Private _lastBarcode As String = Nothing
+    Private _scannerId As String = Nothing
     Private _barcodeAutoScan As Boolean = False
     Private _antennaPort As Integer = 0
     Private _allowReassignment As Boolean = False
