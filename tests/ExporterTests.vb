@@ -11,14 +11,14 @@ Public Class ExporterTests
         Exporter.ExportStationFields(New Station With {.DisplayList_01 = "Bar_Code", .DisplayList_02 = " --- ",
             .DisplayList_03 = ",", .DisplayList_04 = "-", .DisplayList_05 = " Wood ", .DisplayList_06 = "",
             .DisplayList_07 = "-", .DisplayList_20 = "Quantity"})
-        Assert.Equal(New String() {"Bar_Code", " Wood ", "Quantity"}, Exporter.HiddenColumns)
+        Assert.Equal(New String() {"Bar_Code", " Wood ", "Quantity"}, Exporter.DisplayColumns)
     End Sub
 
     <Fact>
     Public Sub MissingStationLeavesNoStaleFields()
         Exporter.ExportStationFields(New Station With {.DisplayList_01 = "Wood"})
         Exporter.ExportStationFields(Nothing)
-        Assert.Empty(Exporter.HiddenColumns)
+        Assert.Empty(Exporter.DisplayColumns)
     End Sub
 
     <Fact>

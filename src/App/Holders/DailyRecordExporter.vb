@@ -4,7 +4,7 @@ Imports NorthernApex.CabineTRACK.Omega
 Namespace App.Holders
 Module DailyRecordExporter
 
-    Public HiddenColumns As List(Of String) = New List(Of String)
+    Public DisplayColumns As List(Of String) = New List(Of String)
 
     ''' <summary>
     ''' Caches the path in a Static local, so only the first call reads the environment and later
@@ -25,7 +25,7 @@ Module DailyRecordExporter
     End Function
 
     ''' <summary>
-    ''' Rebuilds HiddenColumns from the station's twenty display slots. Slot order becomes the
+    ''' Rebuilds DisplayColumns from the station's twenty display slots. Slot order becomes the
     ''' display order used by BuildFieldEntries.
     ''' </summary>
     Public Sub ExportStationFields(ByVal stationInfo As Station)
@@ -33,29 +33,29 @@ Module DailyRecordExporter
             ' Cleared before stationInfo is touched. A Nothing station therefore fails inside the
             ' Try, is logged, and leaves the list empty rather than stale. A failure partway
             ' through the adds leaves it partly filled.
-            HiddenColumns.Clear()
+            DisplayColumns.Clear()
 
             With stationInfo
-                HiddenColumns.Add(.DisplayList_01)
-                HiddenColumns.Add(.DisplayList_02)
-                HiddenColumns.Add(.DisplayList_03)
-                HiddenColumns.Add(.DisplayList_04)
-                HiddenColumns.Add(.DisplayList_05)
-                HiddenColumns.Add(.DisplayList_06)
-                HiddenColumns.Add(.DisplayList_07)
-                HiddenColumns.Add(.DisplayList_08)
-                HiddenColumns.Add(.DisplayList_09)
-                HiddenColumns.Add(.DisplayList_10)
-                HiddenColumns.Add(.DisplayList_11)
-                HiddenColumns.Add(.DisplayList_12)
-                HiddenColumns.Add(.DisplayList_13)
-                HiddenColumns.Add(.DisplayList_14)
-                HiddenColumns.Add(.DisplayList_15)
-                HiddenColumns.Add(.DisplayList_16)
-                HiddenColumns.Add(.DisplayList_17)
-                HiddenColumns.Add(.DisplayList_18)
-                HiddenColumns.Add(.DisplayList_19)
-                HiddenColumns.Add(.DisplayList_20)
+                DisplayColumns.Add(.DisplayList_01)
+                DisplayColumns.Add(.DisplayList_02)
+                DisplayColumns.Add(.DisplayList_03)
+                DisplayColumns.Add(.DisplayList_04)
+                DisplayColumns.Add(.DisplayList_05)
+                DisplayColumns.Add(.DisplayList_06)
+                DisplayColumns.Add(.DisplayList_07)
+                DisplayColumns.Add(.DisplayList_08)
+                DisplayColumns.Add(.DisplayList_09)
+                DisplayColumns.Add(.DisplayList_10)
+                DisplayColumns.Add(.DisplayList_11)
+                DisplayColumns.Add(.DisplayList_12)
+                DisplayColumns.Add(.DisplayList_13)
+                DisplayColumns.Add(.DisplayList_14)
+                DisplayColumns.Add(.DisplayList_15)
+                DisplayColumns.Add(.DisplayList_16)
+                DisplayColumns.Add(.DisplayList_17)
+                DisplayColumns.Add(.DisplayList_18)
+                DisplayColumns.Add(.DisplayList_19)
+                DisplayColumns.Add(.DisplayList_20)
             End With
 
             Dim removeList As List(Of String) = New List(Of String)
@@ -63,12 +63,12 @@ Module DailyRecordExporter
             ' An entry is removed when it is Nothing, empty, or, once trimmed, equals
             ' CONST_ENUMLine, CONST_Comma or "-". Entries that are kept still carry their
             ' surrounding spaces, because the trim is used only for the comparison.
-            For Each columnName As String In HiddenColumns
+            For Each columnName As String In DisplayColumns
                 If Not String.IsNullOrEmpty(columnName) Then
                     If (columnName.Trim() <> CONST_ENUMLine) AndAlso ((columnName.Trim() <> CONST_Comma) AndAlso (columnName.Trim() <> "-")) Then Continue For
                 End If
 
-                ' Matching entries are collected first because removing from HiddenColumns inside
+                ' Matching entries are collected first because removing from DisplayColumns inside
                 ' its own For Each would throw.
                 removeList.Add(columnName)
             Next
@@ -76,7 +76,7 @@ Module DailyRecordExporter
             ' Remove drops only the first match, but every matching slot was added to removeList.
             ' Two "-" slots therefore give two removals, and both are gone.
             For Each entry As String In removeList
-                HiddenColumns.Remove(entry)
+                DisplayColumns.Remove(entry)
             Next
 
         Catch ex As Exception
@@ -92,7 +92,7 @@ Module DailyRecordExporter
     Public Function BuildFieldEntries(ByVal record As DailyRecord) As List(Of FieldEntry)
         Dim entries As List(Of FieldEntry) = New List(Of FieldEntry)
 
-        For Each columnName As String In HiddenColumns
+        For Each columnName As String In DisplayColumns
             entries.Add(New FieldEntry(columnName, GetFieldValue(columnName, record)))
         Next
 
