@@ -11,7 +11,7 @@ Public Class AppConfig
 
     Private Const DefaultRFIDTargetSerialNumber As String = ""
 
-    Private Const DefaultRFIDTxPoweer_dBm As Double = 18.0
+    Private Const DefaultRFIDTxPower_dBm As Double = 18.0
     Private Const DefaultRFIDUseMultiAntennaMode As Boolean = False
 
     Private Const DefaultRFIDWriteTimeout_Sec As Double = 5.0
@@ -70,7 +70,7 @@ Public Class AppConfig
         [HostServerIPAdrs] = DefaultHostServerIP
         [HostServerPort] = DefaultHostServerPort
         [InstalledResourceCode] = "" 'this has no default
-        [TxPower_dBm] = DefaultRFIDTxPoweer_dBm
+        [TxPower_dBm] = DefaultRFIDTxPower_dBm
         [UseMultiAntenna] = DefaultRFIDUseMultiAntennaMode
         [RFIDWriteTimeout_Seconds] = DefaultRFIDWriteTimeout_Sec
         WriteSuccessScreenClear_Seconds = DefaultWriteSuccessScreenClear_Seconds

@@ -518,7 +518,7 @@ Public Class M5eControl
     End Sub
 
     Protected Overrides Sub ThreadMain()
-        Dim Wait1 As System.Threading.WaitHandle() = {Me.Trigger, Me.mCommandQueue.WaitHandle, Me.mWriteTagEvent, Me.mPollReaderEvent}
+        Dim WaitHandles As System.Threading.WaitHandle() = {Me.Trigger, Me.mCommandQueue.WaitHandle, Me.mWriteTagEvent, Me.mPollReaderEvent}
         Dim MainFinish As Boolean = False
         Dim Status As Integer = 3
 
@@ -554,7 +554,7 @@ Public Class M5eControl
                 ' on every pass and the cycle repeats back to back until a stop, timeout or
                 ' verification resets it. With neither set it waits mWakeupInterval and then takes
                 ' the temperature branch.
-                Status = System.Threading.WaitHandle.WaitAny(Wait1, Me.mWakeupInterval, True)
+                Status = System.Threading.WaitHandle.WaitAny(WaitHandles, Me.mWakeupInterval, True)
                 Select Case Status
                     Case 0  'Thread.Trigger.WaitOne()
                         Continue Do
@@ -688,16 +688,16 @@ Public Class M5eControl
         ' Receives the baud rate the reader answered at and stays 115200 unless a connect succeeds
         ' at another rate. With Option Strict Off, passing it to the UInt32 ByRef of
         ' ConnectToReader goes through a converted temporary that is copied back.
-        Dim ComPortNum As Integer = 115200
+        Dim BaudRate As Integer = 115200
         RaiseEvent StatusChange(Me, CtrlState.Initializing)
 
         ' A USB serial number takes precedence. The ComPort and SerialNumber setters clear each
         ' other, so the one assigned last decides.
         If (Not String.IsNullOrEmpty(Me.mSerialNumber)) Then
-            ComStr = Me.ConnectToUSBReader(mSerialNumber, ComPortNum)
+            ComStr = Me.ConnectToUSBReader(mSerialNumber, BaudRate)
 
         ElseIf (Not String.IsNullOrEmpty(Me.mComPort)) Then
-            ComStr = Me.ConnectToReader(mComPort, ComPortNum)
+            ComStr = Me.ConnectToReader(mComPort, BaudRate)
 
         Else
             ComStr = "No Reader ComPort setting given"
@@ -709,7 +709,7 @@ Public Class M5eControl
             Return
         End If
 
-        If (ComPortNum <> 115200) Then
+        If (BaudRate <> 115200) Then
             Call Me.mMercuryComm.SetBaudRate(115200)
         End If
 
