@@ -94,7 +94,7 @@ Public Class AppConfig
         ' The folder must exist before the provider's file path points into it, or the first save
         ' on a fresh machine has nowhere to write.
         If Not IO.Directory.Exists(Global.App.Holders.DailyRecordExporter.GetDataFolderPath()) Then
-            Dim dinfo = IO.Directory.CreateDirectory(Global.App.Holders.DailyRecordExporter.GetDataFolderPath())
+            IO.Directory.CreateDirectory(Global.App.Holders.DailyRecordExporter.GetDataFolderPath())
         End If
 
         provider.ConfigurationSection = sectionName

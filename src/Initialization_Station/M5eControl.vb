@@ -561,7 +561,7 @@ Public Class M5eControl
                     Case 1  'Me.mCommandQueue.WaitOne()
                         Continue Do
                     Case 2  'Me.mWriteTagEvent.WaitOne()
-                        Dim Written As Boolean = Me.ProcessTagWriteCycle()
+                        Me.ProcessTagWriteCycle()
                     Case 3  'Me.mPollReaderEvent.WaitOne()
                         Me.ReadTagsWithTID(6, 500)
                     ' Idle keep-alive. A failed temperature read is treated as a lost reader, and
@@ -569,7 +569,7 @@ Public Class M5eControl
                     Case System.Threading.WaitHandle.WaitTimeout
                         If (Not Me.mMercuryComm.TemperatureC(Me.mTempDegreesC)) Then
                             RaiseEvent StatusChange(Me, CtrlState.Faulted)
-                            Status = Me.CloseConnection()
+                            Me.CloseConnection()
                         End If
                 End Select
 
@@ -594,7 +594,7 @@ Public Class M5eControl
             ' The configuration result is ignored; polling starts even if it failed. Polling reads
             ' the TID bank, so both read starts poll alike.
             Case CtrlEventId.ReadTagStart, CtrlEventId.ReadTagWithTID
-                Dim s As Boolean = Me.ReaderConfigure()
+                Me.ReaderConfigure()
                 Me.mPollReaderEvent.Set()
 
                 Me.mIsIdle = False
@@ -619,16 +619,15 @@ Public Class M5eControl
                 Me.mCurrentTagRec = Nothing
                 Me.mIsIdle = False
                 Me.SetState(CtrlState.WritingTag)
-                Dim s As Boolean = Me.ReaderConfigure()
+                Me.ReaderConfigure()
                 Me.mWriteTagEvent.Set()
 
-                Dim t As Boolean = Me.mProcessTimeOutTimer.Change(Me.mProcessTimeOut_ms, 0)
+                Me.mProcessTimeOutTimer.Change(Me.mProcessTimeOut_ms, 0)
             ' WriteDataResponse is raised before the WriteTagStop that StopWriteTag enqueues; that
             ' stop is handled later in the same drain loop.
             Case CtrlEventId.TagWritten
                 Me.StopWriteTag()
-                Dim Tmp = TryCast(Evt.Data, UShort())
-                RaiseEvent WriteDataResponse(Me, True, Tmp, Nothing)
+                RaiseEvent WriteDataResponse(Me, True, TryCast(Evt.Data, UShort()), Nothing)
             Case CtrlEventId.TagWriteFailed
                 Me.StopWriteTag()
                 Dim ErrMsg As String = TryCast(Evt.Data, String)
@@ -722,7 +721,7 @@ Public Class M5eControl
             Me.mIsIdle = False
             Return
         End If
-        Dim Status As Integer = Me.CloseConnection()
+        Me.CloseConnection()
     End Sub
 
 
@@ -827,7 +826,7 @@ Public Class M5eControl
         ' This uses And, not AndAlso, so ModuleInfo is read even when r is False. The power-save
         ' result does not affect r.
         If (r And Me.mMercuryComm.ModuleInfo.HardwareVersion = 1) Then
-            Dim Saved As Boolean = Me.mMercuryComm.ReaderConfigSet(NorthernApex.RFID.ThingMagic.ReaderConfigCode.TransmitPowerSave, 1)
+            Me.mMercuryComm.ReaderConfigSet(NorthernApex.RFID.ThingMagic.ReaderConfigCode.TransmitPowerSave, 1)
         End If
         If (r) Then
             r = Me.ReaderConfigure()
@@ -862,10 +861,10 @@ Public Class M5eControl
             r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.SingulationAlgorithm, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), CType(NorthernApex.RFID.ThingMagic.C1G2.Q_Algorithm.DynamicQ, Byte), Nothing)
         End If
         If (r) Then
-            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.InventoryTarget, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), CType(0, Byte), CType(Me.mGen2Target, Byte))
+            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.InventoryTarget, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), 0, CType(Me.mGen2Target, Byte))
         End If
         If (r) Then
-            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.StartingQValue, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), Nothing, CType(Me.mGen2StartingQ, Byte))
+            r = Me.mMercuryComm.ProtocolSet(NorthernApex.RFID.ThingMagic.ProtocolValue.StartingQValue, CType(NorthernApex.RFID.ThingMagic.ProtocolValue.DR_COM_CMD, Byte), Nothing, Me.mGen2StartingQ)
         End If
         Return r
 
@@ -1035,7 +1034,6 @@ Public Class M5eControl
     ''' </summary>
     Private Function ProcessTagWriteCycle() As Boolean
         Dim r As Boolean
-        Dim Result As Boolean = True
         Dim TagList As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = Nothing
         Try
             If Me.ReadTIDs(6, 500, TagList) AndAlso TagList.Count > 0 Then
@@ -1085,14 +1083,14 @@ Public Class M5eControl
                                     Me.mCurrentTagRec.Status = TagRecord.TagStatus.WriteError
                                 End If
                             Else
-                                Dim Stopped As Boolean = Me.mWriteTagEvent.Reset()
+                                Me.mWriteTagEvent.Reset()
                                 Me.mCurrentTagRec.Status = TagRecord.TagStatus.Verified
                                 Me.OnTagVerified(Me.mCurrentTagRec)
                             End If
                     End Select
                 End If
             End If
-            r = Result
+            r = True
         Catch ex As Exception
             LogSys.Log(LogLevel.Error, "RfidControl.ProcessTagWriteCycle -- unexpected exception, ex={0}", ex)
             r = False
@@ -1107,7 +1105,7 @@ Public Class M5eControl
     Protected Sub HandleTagWriteNewTag(TA As NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)
         Me.mCurrentTagRec = New TagRecord(TA, CType(Me.mNewTagToWrite, NorthernApex.CabineTRACK.Omega.OMEGA128))
         Dim EPC As NorthernApex.RFID.EPCglobal.TDS.EPCEncoding = Nothing
-        Dim Decoded As Boolean = NorthernApex.CabineTRACK.Omega.OMEGA128.Decode(TA.EPC, EPC)
+        NorthernApex.CabineTRACK.Omega.OMEGA128.Decode(TA.EPC, EPC)
         Dim OmegaTag As NorthernApex.CabineTRACK.Omega.OMEGA128 = TryCast(EPC, NorthernApex.CabineTRACK.Omega.OMEGA128)
         If OmegaTag Is Nothing OrElse Not OmegaTag.Matches(Me.mCurrentTagRec.NewTag) Then
             If Me.WriteTag(Me.mCurrentTagRec.RFIDTag.EPCBytes, Me.mCurrentTagRec.NewTag.Words) Then
@@ -1130,7 +1128,7 @@ Public Class M5eControl
     Private Function WriteTag(SelectData As Byte(), Data As UShort()) As Boolean
         Dim r As Boolean = False
         Try
-            Dim Cleared As Boolean = Me.mMercuryComm.ClearTagBuffer()
+            Me.mMercuryComm.ClearTagBuffer()
             Dim Filter As NorthernApex.RFID.ThingMagic.SelectFilter = NorthernApex.RFID.ThingMagic.SelectFilter.Gen2Select(NorthernApex.RFID.ThingMagic.SelectContents.NONE, False, False, 0, 0, SelectData)
             r = Me.mMercuryComm.Write(0, NorthernApex.RFID.ThingMagic.C1G2.MemoryBank.EPC, 2, Filter, Data, 1000)
         Catch ex As Exception
@@ -1152,7 +1150,7 @@ Public Class M5eControl
     Private Sub OnTagVerified(TagRec As TagRecord)
         RaiseEvent TagWriteResponse(Me, TagRec)
         Me.mWriteTagEvent.Reset()
-        Dim Stopped As Boolean = Me.mProcessTimeOutTimer.Change(-1, -1)
+        Me.mProcessTimeOutTimer.Change(-1, -1)
         Me.SetState(CtrlState.Idle)
         LogSys.Log(LogLevel.Info, "Tag write verified: {0}", TagRec.ToString())
     End Sub
@@ -1174,7 +1172,7 @@ Public Class M5eControl
 
             If (r) Then
                 TagRequest.WriteSuccess = True
-                Dim Cleared As Boolean = Me.mMercuryComm.ClearTagBuffer()
+                Me.mMercuryComm.ClearTagBuffer()
                 Dim TagCount As Byte = 0
                 r = Me.mMercuryComm.Read(NorthernApex.RFID.ThingMagic.AntennaSelection.TAG_SEL_NONE, NorthernApex.RFID.ThingMagic.C1G2.MemoryBank.TID, 0, 6, TagCount, 100)
                 If (Not r) Then
@@ -1258,7 +1256,7 @@ Public Class M5eControl
     ''' </summary>
     Public Shared Function DetectUSBReader(ByRef SerialNumber As String) As Boolean
         Dim Info As NorthernApex.FTDI.FTDI.DeviceInfo = Nothing
-        Dim r As Boolean = NorthernApex.FTDI.FTDI.Find_Device(&H403, Info)
+        NorthernApex.FTDI.FTDI.Find_Device(&H403, Info)
         If (Info IsNot Nothing) Then
             SerialNumber = Info.SerialNumber
         End If

@@ -85,7 +85,6 @@ Public Class TagRecord
     End Sub
 
     Public Sub New(RFIDTag As RFIDTag, NewTag As OMEGA128)
-        _status = TagRecord.TagStatus.Verified
         _rfidTag = RFIDTag
         _newTag = New OMEGA128(NewTag)
         _firstSeen = DateTime.Now

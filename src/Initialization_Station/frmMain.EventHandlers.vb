@@ -81,10 +81,7 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        Dim Status As TagRecord.TagStatus
-        Status = TagRecord.GetTagStatus(rec)
-
-        Select Case Status
+        Select Case TagRecord.GetTagStatus(rec)
             Case TagRecord.TagStatus.Empty
                 SetLabelStyle(lblTagDisplayStatusMsg, FormatMessages.ProgramBegin, Color.Black, Color.Yellow)
 

@@ -77,20 +77,18 @@ Partial Public Class frmMain
     End Sub
 
     Private Function ValidatePassword(ByVal configPassword As String) As Boolean
-        Dim retVal = False
         Using frm As New frmEnterPassword
             If frm.ShowDialog() = DialogResult.OK Then
                 ' The comparison is case-sensitive (ignoreCase is False). A mismatch shows the
                 ' error box and returns False. Cancelling the dialog returns False with no
                 ' message.
                 If String.Compare(frm.PasswordText, configPassword, False) = 0 Then
-                    retVal = True
-                    Return retVal
+                    Return True
                 End If
-                Dim result As DialogResult = MessageBox.Show(GetLanguageString(3935), GetLanguageString(3970), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(GetLanguageString(3935), GetLanguageString(3970), MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End Using
-        Return retVal
+        Return False
     End Function
 
     Private Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs)

@@ -30,7 +30,7 @@ Namespace App.Holders
         Public Shared Sub ShowMainWindow()
             Try
                 If _instance.MainForm Is Nothing OrElse Not _instance.MainForm.Visible Then
-                    Dim result As DialogResult = MessageBox.Show("")
+                    MessageBox.Show("")
                 End If
                 If _instance.MainForm IsNot Nothing Then
                     If _instance.MainForm.InvokeRequired Then
@@ -40,7 +40,7 @@ Namespace App.Holders
                     End If
                 End If
             Catch ex As Exception
-                Dim errorResult As DialogResult = MessageBox.Show("" & ex.Message)
+                MessageBox.Show("" & ex.Message)
                 System.Windows.Forms.Application.Exit()
             End Try
         End Sub
@@ -82,7 +82,7 @@ Namespace App.Holders
         End Sub
 
         Protected Overrides Function OnUnhandledException(ByVal e As Global.Microsoft.VisualBasic.ApplicationServices.UnhandledExceptionEventArgs) As Boolean
-            Dim result As DialogResult = MessageBox.Show("" & e.Exception.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show("" & e.Exception.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return MyBase.OnUnhandledException(e)
         End Function
     End Class
