@@ -563,7 +563,7 @@ Public Class M5eControl
                     Case 2  'Me.mWriteTagEvent.WaitOne()
                         Me.ProcessTagWriteCycle()
                     Case 3  'Me.mPollReaderEvent.WaitOne()
-                        Me.ReadTagsWithTID(6, 500)
+                        Me.ReadTagsWithTID(6, READ_TIMEOUT_MS)
                     ' Idle keep-alive. A failed temperature read is treated as a lost reader, and
                     ' closing the connection makes the next pass reconnect.
                     Case System.Threading.WaitHandle.WaitTimeout
@@ -921,7 +921,7 @@ Public Class M5eControl
     ''' Requests at most NumTags TID reads and always raises RFIDTagsRead, with an empty list when
     ''' nothing was found or the read failed. Only tags that cast to OMEGA128 are reported.
     ''' </summary>
-    Protected Sub ReadTagsWithTID(NumTags As Byte, Optional Timeout_ms As UInt16 = 500)
+    Protected Sub ReadTagsWithTID(NumTags As Byte, Optional Timeout_ms As UInt16 = READ_TIMEOUT_MS)
         Dim TagCount As Byte
         Dim Tags As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = New List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)
         Dim SerialTagList As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = New List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)
@@ -983,7 +983,7 @@ Public Class M5eControl
     ''' EPC-only inventory with a single metadata fetch; tags are reported under the same rules as
     ''' in ReadTagsWithTID.
     ''' </summary>
-    Private Sub ReadTags(Optional Timeout_ms As UInt16 = 500)
+    Private Sub ReadTags(Optional Timeout_ms As UInt16 = READ_TIMEOUT_MS)
         Dim Tags As New List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)
         Dim SerialTagList As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = New List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)
         Dim TagList As List(Of TagActivity) = New List(Of TagActivity)
@@ -1036,7 +1036,7 @@ Public Class M5eControl
         Dim r As Boolean
         Dim TagList As List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag) = Nothing
         Try
-            If Me.ReadTIDs(6, 500, TagList) AndAlso TagList.Count > 0 Then
+            If Me.ReadTIDs(6, READ_TIMEOUT_MS, TagList) AndAlso TagList.Count > 0 Then
                 If TagList.Count > 1 Then
                     RaiseEvent TagWriteResponse(Me, New TagRecord("More than one tag in RFID field, count=" & TagList.Count.ToString()))
                     Me.mWriteTagEvent.Reset()
